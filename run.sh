@@ -26,7 +26,8 @@ stop() {
 }
 trap stop EXIT
 
-dotnet "$root/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" 14330 \
+port=$(grep -o 'Data Source=127.0.0.1,[0-9]*' "$root/src/Web.config" | cut -d, -f2)
+dotnet "$root/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$port" \
     "Host=127.0.0.1;Username=remit;Password=remit;Database=remit" > "$work/sqlserver.log" 2>&1 &
 pids+=($!)
 MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:9081 > "$work/fastcgi.log" 2>&1 &

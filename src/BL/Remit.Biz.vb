@@ -35,6 +35,7 @@ Namespace Global.BL.Remit.Biz
                 For Each field As DataRowView In parFormatDT.DefaultView
                     Dim strName As String = field("rmdFieldName")
                     Dim intLength As Integer = field("rmdLength")
+                    Dim intStart As Integer = field("StartPostition") - 1
                     Dim strValue As String = ""
                     Dim isNumber As Boolean = False
                     If parPayeeDT.Columns.Contains(strName) Then
@@ -47,10 +48,10 @@ Namespace Global.BL.Remit.Biz
                     Loop
                     Dim strFill As New String(If(isNumber, "0"c, " "c), intLength - enc.GetByteCount(strValue))
                     Dim bytes As Byte() = enc.GetBytes(If(isNumber, strFill & strValue, strValue & strFill))
-                    Do While line.Length < field("StartPostition") - 1
+                    Do While line.Length < intStart
                         line.WriteByte(32)
                     Loop
-                    line.Position = field("StartPostition") - 1
+                    line.Position = intStart
                     line.Write(bytes, 0, bytes.Length)
                 Next
                 line.WriteTo(ms)

@@ -7,12 +7,15 @@ Imports BL.Remit.Biz.MediaFileFun
 Imports DB.ActPayee.DAT.actPayeeSqlFun
 
 Partial Public Class FrmMediaFile
-    Inherits System.Web.UI.Page
+    Inherits MyCoreTools.MyBasePage
 
     Dim intDefRmfNo As Integer
     Dim intAceYear As Integer
     Dim intAceNo As Integer
 
+    Private Sub FrmMediaFile_Init(sender As Object, e As EventArgs) Handles Me.Init
+        CheckSession = True
+    End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim dt As DataTable

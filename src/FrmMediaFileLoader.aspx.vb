@@ -65,7 +65,7 @@ Partial Public Class FrmMediaFileLoader
             MyWebTools.WebMsgBox.Show(strMsg)
         Else
             Dim strSave As String
-            strSave = Format(Today, "yyyyMMdd-HHmmss") & "-" & Guid.NewGuid.ToString()
+            strSave = Format(Now, "yyyyMMdd-HHmmss") & "-" & Guid.NewGuid.ToString()
             FileUpload1.PostedFile.SaveAs(strPath & strSave)
             lbFilePath.Text = strPath & strSave
             strFileNameAndExt = lbFilePath.Text.Split("\")(UBound(lbFilePath.Text.Split("\")))

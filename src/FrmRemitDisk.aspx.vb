@@ -55,20 +55,25 @@ Public Class FrmRemitDisk
 
     Protected Sub BtnMediaFile_Click(sender As Object, e As System.EventArgs) Handles BtnMediaFile.Click
         Dim tmpConn As SqlClient.SqlConnection = DBSQLTool.NewCn
+        Dim tmpTran As SqlClient.SqlTransaction = Nothing
         Try
             tmpConn.Open()
             Dim aceTbl As DataTable = actPayeeSqlFun.GetActPayeeDT(objParamBox("aceYear").ToString, objParamBox("aceNo").ToString, , , , tmpConn)
             If DDLRmfNo.SelectedValue <> "" Then
                 Dim tmptbl As DataTable = rmtMediaFileFun.GetSelectDT(CInt(DDLRmfNo.SelectedValue), , , , tmpConn)
-                ' Payees are flagged "1" with the chosen date before the file is built. Nothing
-                ' here rolls that back if DownloadMediaFile throws, and the error only shows as a
-                ' message box.
-                actPayeeFun.UpdateAceTransferData(objParamBox("aceYear").ToString, objParamBox("aceNo").ToString, "1", ObjCtrlTool.GetCtrlVal(Me, "ctl_RemitDate"), tmpConn)
+                ' Payees are flagged "1" with the chosen date before the file is built, in a
+                ' transaction that is rolled back if DownloadMediaFile throws.
+                tmpTran = tmpConn.BeginTransaction()
+                actPayeeFun.UpdateAceTransferData(objParamBox("aceYear").ToString, objParamBox("aceNo").ToString, "1", ObjCtrlTool.GetCtrlVal(Me, "ctl_RemitDate"), tmpConn, tmpTran)
                 MediaFileFun.DownloadMediaFile(tmptbl, aceTbl)
             Else
                 WebMsgBox.Show("請選譯檔案格式！")
             End If
+        Catch ex As Threading.ThreadAbortException
+            ' DownloadMediaFile ends the response once the file is written: the flags stand.
+            tmpTran.Commit()
         Catch ex As Exception
+            If tmpTran IsNot Nothing Then tmpTran.Rollback()
             WebMsgBox.Show(ex.Message)
         Finally
             ' This runs after success, after an error and on the no-format path, so the connection
@@ -95,6 +100,8 @@ Public Class FrmRemitDisk
                     tmpStr = tmpStr & "&" & String.Format("{0}={1}", key, queryStrings(key))
                 Next
                 parUrl = parUrl.Substring(0, parUrl.IndexOf("?") + IIf(queryStrings.Count > 0, 1, 0)) & "A=A" & tmpStr
+            Else
+                parUrl = parUrl.Substring(0, parUrl.IndexOf("?"))
             End If
             Return parUrl
         End If

@@ -35,9 +35,12 @@ Public Class JobTests
 
     <Fact>
     Public Sub Job2_MediaFileDownloadsAndFlagsPayees()
-        AssertMediaFile(PostRemitDisk("BtnMediaFile", "1", "115/01/02"))
-        Dim payees As New DataTable
         Dim connStr As String = XDocument.Load("../../../../src/Web.config").Descendants("add").First(Function(e) e.@name = "DBConnStr").@connectionString
+        Call New SqlDataAdapter("INSERT INTO dbo.rmtMediaFile VALUES (9, 'no fields')", connStr).Fill(New DataTable)
+        AssertMediaFile(PostRemitDisk("BtnMediaFile", "1", "115/01/02"))
+        ' A format with no fields fails after the payees are flagged: their flags are taken back.
+        Assert.Contains("alert(", PostRemitDisk("BtnMediaFile", "9", "115/03/04").Content.ReadAsStringAsync().Result)
+        Dim payees As New DataTable
         Call New SqlDataAdapter("SELECT transferFlag, transferDate FROM dbo.actPayee WHERE aceYear = 115 AND aceNo = 1", connStr).Fill(payees)
         Assert.Equal({"1|115/01/02", "1|115/01/02", "1|115/01/02"}, payees.Rows.Cast(Of DataRow).Select(Function(row) row(0) & "|" & row(1)))
     End Sub
@@ -59,6 +62,7 @@ Public Class JobTests
         Dim browser As Browser = Browser.SignedIn()
         AssertMediaFile(browser.Client.GetAsync(RemitDisk & "&autogenfile=1").Result)
         Assert.Null(browser.Client.GetAsync("FrmMediaFile.aspx?aceYear=115&aceNo=1").Result.Content.Headers.ContentDisposition)
+        Assert.Equal("/SignIn.axd", New Browser().Client.GetAsync("FrmMediaFile.aspx?rmfNo=1&aceYear=115&aceNo=1").Result.RequestMessage.RequestUri.AbsolutePath)
     End Sub
 
     Private Shared Function Upload(fileName As String, bytes As Byte()) As String
@@ -81,6 +85,7 @@ Public Class JobTests
     <Fact>
     Public Sub Job8_DeleteParamDropsTheParameter()
         Assert.Equal("http://h/FrmRemitDisk.aspx?A=A&aceYear=115&aceNo=1", FrmRemitDisk.DeleteParam("http://h/FrmRemitDisk.aspx?aceYear=115&rmfNo=1&aceNo=1", "rmfNo"))
+        Assert.Equal("http://h/FrmRemitDisk.aspx", FrmRemitDisk.DeleteParam("http://h/FrmRemitDisk.aspx?rmfNo=1", "rmfNo"))
     End Sub
 
     ' The error paths and rules that the jobs rest on.

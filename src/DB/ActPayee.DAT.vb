@@ -24,9 +24,10 @@ Namespace Global.DB.ActPayee.DAT
     Public Class actPayeeFun
         ''' <summary>Sets the transfer flag and transfer date of every payee of the batch; returns the rows changed.</summary>
         Public Shared Function UpdateAceTransferData(ByVal parAceYear As Integer, ByVal parAceNo As Integer, ByVal parTransferFlag As String,
-                                                     ByVal parTransferDate As String, ByVal parCn As SqlConnection) As Integer
+                                                     ByVal parTransferDate As String, ByVal parCn As SqlConnection,
+                                                     Optional ByVal parTran As SqlTransaction = Nothing) As Integer
             Using cmd As New SqlCommand("UPDATE dbo.actPayee SET transferFlag = @parTransferFlag, transferDate = @parTransferDate " & _
-                                        "WHERE aceYear = @parAceYear AND aceNo = @parAceNo", parCn)
+                                        "WHERE aceYear = @parAceYear AND aceNo = @parAceNo", parCn, parTran)
                 cmd.Parameters.Add(DBSQLTool.GetSqlParameter("@parTransferFlag", parTransferFlag, SqlDbType.NVarChar))
                 cmd.Parameters.Add(DBSQLTool.GetSqlParameter("@parTransferDate", parTransferDate, SqlDbType.NVarChar))
                 cmd.Parameters.Add(DBSQLTool.GetSqlParameter("@parAceYear", parAceYear, SqlDbType.SmallInt))

@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server. It listens on 127.0.0.1 and speaks to SqlClient the part of TDS
-' (MS-TDS) that the site uses: pre-login without encryption, login, SQL batches and the
-' sp_executesql RPC. Every statement runs on PostgreSQL through Npgsql, with the @-named
-' parameters handed over by name; rows, counts and errors all come from PostgreSQL.
+' (MS-TDS) that the site uses: pre-login without encryption, login, SQL batches, the
+' sp_executesql RPC and local transactions. Every statement runs on PostgreSQL through Npgsql,
+' with the @-named parameters handed over by name; rows, counts and errors all come from PostgreSQL.
 ' Usage: SqlServer <port> <Npgsql connection string>
 Imports System.IO
 Imports System.Net
@@ -50,6 +50,17 @@ Module SqlServer
                         Done(w, &HFD, 0, 0)
                     Case 1, 3 ' SQL batch, RPC
                         Execute(pg, msg, type = 3, w)
+                    Case &HE ' transaction manager request: 5 begin, 7 commit, 8 rollback
+                        Dim request As Integer = BitConverter.ToUInt16(msg, BitConverter.ToInt32(msg, 0))
+                        Call New NpgsqlCommand(If(request = 5, "BEGIN", If(request = 7, "COMMIT", "ROLLBACK")), pg).ExecuteNonQuery()
+                        ' ENVCHANGE 8 (begun) carries the new descriptor, 9 and 10 (ended) the old one.
+                        Dim env As New BinaryWriter(New MemoryStream)
+                        env.Write(CByte(If(request = 5, 8, request + 2)))
+                        If request <> 5 Then env.Write(CByte(0))
+                        env.Write(CByte(8)) : env.Write(1L)
+                        If request = 5 Then env.Write(CByte(0))
+                        Token(w, &HE3, env)
+                        Done(w, &HFD, 0, 0)
                     Case 6 ' attention
                         Done(w, &HFD, &H20, 0)
                 End Select

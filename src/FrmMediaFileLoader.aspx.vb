@@ -14,7 +14,7 @@ Imports MyCoreTools.MySessionTools
 Partial Public Class FrmMediaFileLoader
     Inherits MyCoreTools.MyBasePage
 
-    Private Sub FrmBatchTrl_Init(sender As Object, e As EventArgs) Handles Me.Init
+    Private Sub FrmMediaFileLoader_Init(sender As Object, e As EventArgs) Handles Me.Init
         CheckAuthentication = False
         CheckSession = True
         AddMetaNoCache = True

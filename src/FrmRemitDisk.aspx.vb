@@ -18,13 +18,13 @@ Public Class FrmRemitDisk
 
 #Region "Life Cycle"
 
-    Private Sub FrmBatchTrl_Init(sender As Object, e As System.EventArgs) Handles Me.Init
+    Private Sub FrmRemitDisk_Init(sender As Object, e As System.EventArgs) Handles Me.Init
         CheckAuthentication = False
         CheckSession = True
         AddMetaNoCache = True
     End Sub
 
-    Private Sub FrmBatchTrl_InitComplete(sender As Object, e As System.EventArgs) Handles Me.InitComplete
+    Private Sub FrmRemitDisk_InitComplete(sender As Object, e As System.EventArgs) Handles Me.InitComplete
     End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -45,10 +45,10 @@ Public Class FrmRemitDisk
         End If
     End Sub
 
-    Private Sub FrmBatchTrl_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
+    Private Sub FrmRemitDisk_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
     End Sub
 
-    Private Sub FrmBatchTrl_PreRenderComplete(sender As Object, e As System.EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmRemitDisk_PreRenderComplete(sender As Object, e As System.EventArgs) Handles Me.PreRenderComplete
     End Sub
 
 #End Region

@@ -33,9 +33,9 @@ Partial Public Class FrmMediaFileLoader
 
     Protected Sub btnUpload_Click(sender As Object, e As EventArgs) Handles btnUpload.Click
         Dim strPath As String = MyWebTools.ConfigTool.GetAppSettingVal("DefUploadFolder") & ""
-        Dim intType As String
-        Dim strExtension, strfilename As String
-        Dim strName As String
+        Dim strContentType As String
+        Dim strName, strfilename As String
+        Dim strExtension As String
         Dim strFileNameAndExt As String
         Dim strFilePath As String
         Dim strMsg As String
@@ -52,15 +52,15 @@ Partial Public Class FrmMediaFileLoader
         End If
 
         strfilename = FileUpload1.PostedFile.FileName
-        intType = FileUpload1.PostedFile.ContentType
+        strContentType = FileUpload1.PostedFile.ContentType
         _fileSize = Math.Round(FileUpload1.PostedFile.ContentLength / 1024, 2)
 
         itemArray = strfilename.Split("\")
         strFileNameAndExt = itemArray(UBound(itemArray))
         strFilePath = Left(strfilename, Len(strfilename) - Len(strFileNameAndExt))
-        strName = strFileNameAndExt.Split(".")(UBound(strFileNameAndExt.Split(".")))
-        strExtension = Left(strFileNameAndExt, Len(strFileNameAndExt) - Len(strName))
-        If strExtension = Nothing Then
+        strExtension = strFileNameAndExt.Split(".")(UBound(strFileNameAndExt.Split(".")))
+        strName = Left(strFileNameAndExt, Len(strFileNameAndExt) - Len(strExtension))
+        If strName = Nothing Then
             strMsg = "您尚未指定上傳檔案。"
             MyWebTools.WebMsgBox.Show(strMsg)
         Else

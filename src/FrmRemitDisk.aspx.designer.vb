@@ -29,7 +29,7 @@ Partial Public Class FrmRemitDisk
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改欄位宣告位置，請將實際欄位宣告從設訂工具檔案
+    '''修改欄位宣告位置，請將實際欄位宣告從設計工具檔案
     '''移至程式碼後置檔案。
     '''</remarks>
     Protected WithEvents ctl_RemitDate As Global.System.Web.UI.WebControls.TextBox

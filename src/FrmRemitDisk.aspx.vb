@@ -99,7 +99,7 @@ Public Class FrmRemitDisk
                 For Each key In queryStrings
                     tmpStr = tmpStr & "&" & String.Format("{0}={1}", key, queryStrings(key))
                 Next
-                parUrl = parUrl.Substring(0, parUrl.IndexOf("?") + IIf(queryStrings.Count > 0, 1, 0)) & "A=A" & tmpStr
+                parUrl = parUrl.Substring(0, parUrl.IndexOf("?") + 1) & "A=A" & tmpStr
             Else
                 parUrl = parUrl.Substring(0, parUrl.IndexOf("?"))
             End If
@@ -124,8 +124,7 @@ Public Class FrmRemitDisk
             prmArray.Add(DBSQLTool.GetSqlParameter("@parRemitDate", SqlTypes.SqlDateTime.Null, SqlDbType.VarChar))
         End If
 
-        Dim tmpTbl As DataTable = DBSQLTool.GetDBTable(strSQL, prmArray)
-        Return tmpTbl
+        Return DBSQLTool.GetDBTable(strSQL, prmArray)
     End Function
 
     Protected Sub BtnMediaFileList_Click(sender As Object, e As System.EventArgs) Handles BtnMediaFileList.Click

@@ -4,7 +4,7 @@ Imports System.Text
 Imports NPOI.HSSF.UserModel
 Imports Xunit
 
-Public Class JobTests
+Public Class PageTests
     Const RemitDisk As String = "FrmRemitDisk.aspx?aceYear=115&aceNo=1&rmfNo=1"
 
     Private Shared Function PostRemitDisk(button As String, rmfNo As String, remitDate As String) As HttpResponseMessage
@@ -27,14 +27,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job1_RemitDiskShowsTodayAndFormats()
+    Public Sub RemitDiskShowsTodayAndFormats()
         Dim html As String = Browser.SignedIn().GetPage(RemitDisk)
         Assert.Contains(String.Format("value=""{0}/{1:MM}/{1:dd}""", Today.Year - 1911, Today), html)
         Assert.Contains("<option value=""""></option>" & vbLf & vbTab & "<option selected=""selected"" value=""1"">臺灣銀行</option>", html.Replace(vbCr, ""))
     End Sub
 
     <Fact>
-    Public Sub Job2_MediaFileDownloadsAndFlagsPayees()
+    Public Sub MediaFileDownloadsAndFlagsPayees()
         Dim connStr As String = XDocument.Load("../../../../src/Web.config").Descendants("add").First(Function(e) e.@name = "DBConnStr").@connectionString
         Call New SqlDataAdapter("INSERT INTO dbo.rmtMediaFile VALUES (9, 'no fields')", connStr).Fill(New DataTable)
         AssertMediaFile(PostRemitDisk("BtnMediaFile", "1", "115/01/02"))
@@ -46,19 +46,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_RemitListHoldsTheBatchAndTheUser()
+    Public Sub RemitListHoldsTheBatchAndTheUser()
         Dim rows = ReadXls(PostRemitDisk("BtnMediaFileList", "1", "115/12/16"), "MF700.xls")
         Assert.Equal(4, rows.Count) ' the column names and three payees
         Assert.Equal({"臺灣銀行", "2026/12/16", "tester", "1", "王小明", "0040037", "037001234567", "12000"}, rows(1))
     End Sub
 
     <Fact>
-    Public Sub Job4_RemitTotalDownloads()
+    Public Sub RemitTotalDownloads()
         Assert.Equal(4, ReadXls(PostRemitDisk("BtnMediaTotal", "1", "115/12/16"), "MFT700.xls").Count)
     End Sub
 
     <Fact>
-    Public Sub Job5_MediaFileByAddress()
+    Public Sub MediaFileByAddress()
         Dim browser As Browser = Browser.SignedIn()
         AssertMediaFile(browser.Client.GetAsync(RemitDisk & "&autogenfile=1").Result)
         Assert.Null(browser.Client.GetAsync("FrmMediaFile.aspx?aceYear=115&aceNo=1").Result.Content.Headers.ContentDisposition)
@@ -70,7 +70,7 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub Job6_UploadIsSavedUnderUploadFiles()
+    Public Sub UploadIsSavedUnderUploadFiles()
         Dim bytes As Byte() = Encoding.Default.GetBytes("0040037037001234567" & vbCrLf)
         Dim path As String = Text.RegularExpressions.Regex.Match(Upload("media.txt", bytes), "<span id=""lbFilePath"">([^<]+)</span>").Groups(1).Value
         Assert.Contains("\UploadFiles\", path)
@@ -78,17 +78,17 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job7_RemitListPageOpens()
+    Public Sub RemitListPageOpens()
         Assert.Contains("<form method=""post"" action=""remitList.aspx""", New Browser().GetPage("remitList.aspx"))
     End Sub
 
     <Fact>
-    Public Sub Job8_DeleteParamDropsTheParameter()
+    Public Sub DeleteParamDropsTheParameter()
         Assert.Equal("http://h/FrmRemitDisk.aspx?A=A&aceYear=115&aceNo=1", FrmRemitDisk.DeleteParam("http://h/FrmRemitDisk.aspx?aceYear=115&rmfNo=1&aceNo=1", "rmfNo"))
         Assert.Equal("http://h/FrmRemitDisk.aspx", FrmRemitDisk.DeleteParam("http://h/FrmRemitDisk.aspx?rmfNo=1", "rmfNo"))
     End Sub
 
-    ' The error paths and rules that the jobs rest on.
+    ' The error paths and rules that the pages rest on.
 
     <Fact>
     Public Sub MediaFileWithoutFormatAlerts()
